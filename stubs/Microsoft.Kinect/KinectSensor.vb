@@ -11,7 +11,6 @@ Namespace Global.Microsoft.Kinect
         Public Shared ReadOnly Property KinectSensors As New List(Of KinectSensor) From {New KinectSensor()}
 
         Private frameTimer As Timer
-        Private context As SynchronizationContext
 
         Public Event AllFramesReady As EventHandler(Of AllFramesReadyEventArgs)
 
@@ -28,7 +27,7 @@ Namespace Global.Microsoft.Kinect
 
         ' Frames come about 30 times a second, on the thread that started the sensor.
         Public Sub Start()
-            context = If(SynchronizationContext.Current, New SynchronizationContext())
+            Dim context = If(SynchronizationContext.Current, New SynchronizationContext())
             frameTimer = New Timer(Sub() context.Post(AddressOf RaiseFrame, Nothing), Nothing, 0, 33)
         End Sub
 
@@ -39,10 +38,8 @@ Namespace Global.Microsoft.Kinect
         End Sub
 
         Public Sub [Stop]()
-            If frameTimer IsNot Nothing Then
-                frameTimer.Dispose()
-                frameTimer = Nothing
-            End If
+            frameTimer?.Dispose()
+            frameTimer = Nothing
         End Sub
 
         Public Sub Dispose() Implements IDisposable.Dispose
