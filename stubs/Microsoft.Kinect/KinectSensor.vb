@@ -1,7 +1,9 @@
 ' Stand-in for the Kinect for Windows SDK 1.x and its sensor: one sensor that sees one person,
-' fully tracked, standing at the centre 2 m away. It has no camera and no microphone array.
+' fully tracked, standing at the centre 2 m away. It has no camera; the machine's default
+' microphone, heard through NAudio, stands in for its microphone array.
 Imports System.IO
 Imports System.Threading
+Imports NAudio.Wave
 
 Namespace Global.Microsoft.Kinect
 
@@ -40,6 +42,7 @@ Namespace Global.Microsoft.Kinect
         Public Sub [Stop]()
             frameTimer?.Dispose()
             frameTimer = Nothing
+            AudioSource.Stop()
         End Sub
 
         Public Sub Dispose() Implements IDisposable.Dispose
@@ -47,11 +50,84 @@ Namespace Global.Microsoft.Kinect
         End Sub
     End Class
 
+    ' The machine's default microphone stands in for the microphone array.
     Public Class KinectAudioSource
-        ' The stand-in has no microphone array: its stream is empty.
+        Private microphone As MicrophoneStream
+
         Public Function Start() As Stream
-            Return New MemoryStream()
+            microphone = New MicrophoneStream()
+            Return microphone
         End Function
+
+        Friend Sub [Stop]()
+            microphone?.Dispose()
+            microphone = Nothing
+        End Sub
+    End Class
+
+    ' 16 kHz, 16-bit mono PCM, as the array gives it. A read waits for sound, and the stream ends
+    ' only when the sensor stops.
+    Friend Class MicrophoneStream
+        Inherits Stream
+
+        Private ReadOnly waveIn As New WaveInEvent With {.WaveFormat = New WaveFormat(16000, 16, 1)}
+        Private ReadOnly heard As New BufferedWaveProvider(waveIn.WaveFormat) With {.ReadFully = False, .DiscardOnBufferOverflow = True}
+        Private stopped As Boolean
+
+        Public Sub New()
+            AddHandler waveIn.DataAvailable, Sub(sender, e) heard.AddSamples(e.Buffer, 0, e.BytesRecorded)
+            waveIn.StartRecording()
+        End Sub
+
+        Public Overrides Function Read(buffer As Byte(), offset As Integer, count As Integer) As Integer
+            Do While heard.BufferedBytes = 0 AndAlso Not stopped
+                Thread.Sleep(10)
+            Loop
+            Return heard.Read(buffer, offset, count)
+        End Function
+
+        Protected Overrides Sub Dispose(disposing As Boolean)
+            If Not stopped Then
+                stopped = True
+                waveIn.StopRecording()
+                waveIn.Dispose()
+            End If
+            MyBase.Dispose(disposing)
+        End Sub
+
+        Public Overrides ReadOnly Property CanRead As Boolean = True
+        Public Overrides ReadOnly Property CanSeek As Boolean = False
+        Public Overrides ReadOnly Property CanWrite As Boolean = False
+
+        Public Overrides ReadOnly Property Length As Long
+            Get
+                Throw New NotSupportedException()
+            End Get
+        End Property
+
+        Public Overrides Property Position As Long
+            Get
+                Throw New NotSupportedException()
+            End Get
+            Set(value As Long)
+                Throw New NotSupportedException()
+            End Set
+        End Property
+
+        Public Overrides Sub Flush()
+        End Sub
+
+        Public Overrides Function Seek(offset As Long, origin As SeekOrigin) As Long
+            Throw New NotSupportedException()
+        End Function
+
+        Public Overrides Sub SetLength(value As Long)
+            Throw New NotSupportedException()
+        End Sub
+
+        Public Overrides Sub Write(buffer As Byte(), offset As Integer, count As Integer)
+            Throw New NotSupportedException()
+        End Sub
     End Class
 
     Public Class SkeletonStream

@@ -1,5 +1,5 @@
 ' Replacement for the Microsoft Speech Platform's recognizer: it hands on to the .NET Framework's
-' own System.Speech.Recognition, which listens on the default microphone.
+' own System.Speech.Recognition, which listens to the audio stream it is given.
 Namespace Global.Microsoft.Speech.Recognition
 
     Public Class Choices
@@ -42,8 +42,8 @@ Namespace Global.Microsoft.Speech.Recognition
             inner.LoadGrammar(grammar.Inner)
         End Sub
 
-        Public Sub SetInputToDefaultAudioDevice()
-            inner.SetInputToDefaultAudioDevice()
+        Public Sub SetInputToAudioStream(audioSource As IO.Stream, audioFormat As AudioFormat.SpeechAudioFormatInfo)
+            inner.SetInputToAudioStream(audioSource, audioFormat.Inner)
         End Sub
 
         Public Sub RecognizeAsync(mode As RecognizeMode)
